@@ -94,7 +94,7 @@ Namespace Tests
         .enganche = 1000
         .interes_anual = 0.08
         .manejo_anual = 0.14
-        .mora_mensual = 0.0025
+        .mora_mensual = 0.025
 
         .dias_gracia = 15
         .cantidad_cuotas = 10
