@@ -175,6 +175,15 @@ Public Class Cuota
   End Property
 
   ''' <summary>
+  ''' Total de gastos de la cuota para el concepto dado; la cadena vacía da el total de todos
+  ''' </summary>
+  Default Public ReadOnly Property Item(ByVal tipoGasto As String) As Decimal
+    Get
+      Return total_gastos(tipoGasto)
+    End Get
+  End Property
+
+  ''' <summary>
   ''' Permite obtener el total de gastos por pagar por cada título
   ''' </summary>
   ''' <param name="tipoGasto">Permite específicar qué tipo de gasto se quiere obtener. Si se omite o la cadena es vacía entrega el total de todos los gastos</param>
@@ -326,7 +335,7 @@ Public Class Cuota
                   ByVal capital As Decimal, _
                   ByVal interes As Decimal, _
                   ByVal manejo As Decimal, _
-                  ByVal saldo_capital As Decimal _
+                  Optional ByVal saldo_capital As Decimal = 0 _
                  )
     ' Only original amounts are set; mora and every outstanding amount stay zero until assigned,
     ' so a new instalment without expenses reports pagada as True.

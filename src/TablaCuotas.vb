@@ -337,7 +337,7 @@ Public Class TablaCuotas
         Get
             Dim total As Decimal = 0
             For Each cuota As Cuota In _cuotas
-                total += cuota.get_total_gastos_por_pagar
+                total += cuota.total_gastos_por_pagar
             Next
             Return total
         End Get
@@ -460,13 +460,13 @@ Public Class TablaCuotas
 
     ''' <summary>
     ''' An empty tipoGasto is passed straight to the instalment's Item and
-    ''' get_total_gastos_por_pagar. Otherwise it selects a single expense concept.
+    ''' total_gastos_por_pagar. Otherwise it selects a single expense concept.
     ''' </summary>
     Public ReadOnly Property gastos_pagado(Optional ByVal tipoGasto As String = "") As Decimal
         Get
             Dim saldo As Decimal = 0
             For Each cuota As Cuota In _cuotas
-                saldo += (cuota.Item(tipoGasto) - cuota.get_total_gastos_por_pagar(tipoGasto))
+                saldo += (cuota.Item(tipoGasto) - cuota.total_gastos_por_pagar(tipoGasto))
             Next
             Return saldo
         End Get
@@ -680,7 +680,7 @@ Public Class TablaCuotas
                 If esAnticipada Then
                     ' For an early payment, an instalment counts as settled only once its expenses
                     ' are covered as well as its capital.
-                    monto_por_pagar += cuota.get_total_gastos_por_pagar()
+                    monto_por_pagar += cuota.total_gastos_por_pagar()
                 End If
 
                 If monto_por_pagar <= monto_pagado Then
@@ -1022,7 +1022,7 @@ vencidas:
             .cuotaCapitalPagado += cuota.capital_por_pagar
             .cuotaInteresPagado += cuota.interes_por_pagar
             .cuotaManejoPagado += cuota.manejo_por_pagar
-            .cuotaGastosPagados += cuota.get_total_gastos_por_pagar()
+            .cuotaGastosPagados += cuota.total_gastos_por_pagar()
             .cuotaMoraPagada += cuota.mora_por_pagar
         End With
     End Sub

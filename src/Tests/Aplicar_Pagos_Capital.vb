@@ -243,7 +243,7 @@ Public Class Aplicar_Pagos_Capital
                 ' Iva, first in sort order, is fully paid.
                 Assert.AreEqual(0D, c.gastos.Item(0).monto_por_pagar)
                 ' 175 - 100 = 75 still owed, the Agua 50 plus the Escritura 25.
-                Assert.AreEqual(75D, c.get_total_gastos_por_pagar(""))
+                Assert.AreEqual(75D, c.total_gastos_por_pagar(""))
                 ' Capital is still the reference capital, because fees absorb the whole receipt
                 ' before any capital is paid.
                 Assert.AreEqual(tabla.Item(c.index - 1).capital, c.capital_por_pagar)
@@ -282,7 +282,7 @@ Public Class Aplicar_Pagos_Capital
                 Assert.AreEqual(0D, c.gastos.Item(0).monto_por_pagar)
                 Assert.AreEqual(0D, c.gastos.Item(1).monto_por_pagar)
                 ' 175 - 150 = 25, the Escritura share.
-                Assert.AreEqual(25D, c.get_total_gastos_por_pagar(""))
+                Assert.AreEqual(25D, c.total_gastos_por_pagar(""))
                 Assert.AreEqual(tabla.Item(c.index - 1).capital, c.capital_por_pagar)
             Else
                 Dim t As Cuota = tabla.Item(c.index - 1)
@@ -319,7 +319,7 @@ Public Class Aplicar_Pagos_Capital
                 Assert.AreEqual(0D, c.gastos.Item(2).monto_por_pagar)
                 ' Every fee is settled, yet the instalment stays unpaid because its capital is
                 ' still owed.
-                Assert.AreEqual(0D, c.get_total_gastos_por_pagar(""))
+                Assert.AreEqual(0D, c.total_gastos_por_pagar(""))
                 Assert.AreEqual(tabla.Item(c.index - 1).capital, c.capital_por_pagar)
             Else
                 Dim t As Cuota = tabla.Item(c.index - 1)
@@ -355,7 +355,7 @@ Public Class Aplicar_Pagos_Capital
                 Assert.AreEqual(0D, c.gastos.Item(0).monto_por_pagar)
                 Assert.AreEqual(0D, c.gastos.Item(1).monto_por_pagar)
                 Assert.AreEqual(0D, c.gastos.Item(2).monto_por_pagar)
-                Assert.AreEqual(0D, c.get_total_gastos_por_pagar(""))
+                Assert.AreEqual(0D, c.total_gastos_por_pagar(""))
                 ' 920.24 - 690.18 = 230.06 of capital left.
                 Assert.AreEqual(tabla.Item(c.index - 1).capital - 690.18D, c.capital_por_pagar)
                 ' 690.18 is exactly 75% of 920.24, so a quarter of the instalment's interest is
@@ -414,7 +414,7 @@ Public Class Aplicar_Pagos_Capital
                 Assert.AreEqual(0D, c.gastos.Item(0).monto_por_pagar)
                 Assert.AreEqual(0D, c.gastos.Item(1).monto_por_pagar)
                 Assert.AreEqual(0D, c.gastos.Item(2).monto_por_pagar)
-                Assert.AreEqual(0D, c.get_total_gastos_por_pagar(""))
+                Assert.AreEqual(0D, c.total_gastos_por_pagar(""))
                 Assert.AreEqual(tabla.Item(c.index - 1).capital - 690.18D, c.capital_por_pagar)
                 Assert.AreEqual( _
                     Decimal.Round(c.interes * 0.25D, 2, MidpointRounding.ToEven), _

@@ -67,10 +67,10 @@ Namespace Tests
         Assert.AreEqual(33.03D, m_venta.mora_pagado)
         ' An empty name asks for the sum over all expenses, and a name asks for that expense
         ' alone.
-        Assert.AreEqual(175D, m_venta.get_gastos_pagado(""))
-        Assert.AreEqual(100D, m_venta.get_gastos_pagado("Iva"))
-        Assert.AreEqual(50D, m_venta.get_gastos_pagado("Agua"))
-        Assert.AreEqual(25D, m_venta.get_gastos_pagado("Escritura"))
+        Assert.AreEqual(175D, m_venta.gastos_pagado(""))
+        Assert.AreEqual(100D, m_venta.gastos_pagado("Iva"))
+        Assert.AreEqual(50D, m_venta.gastos_pagado("Agua"))
+        Assert.AreEqual(25D, m_venta.gastos_pagado("Escritura"))
     End Sub
 
     <Test()> Public Sub DosCuotasCompletasRecibos()
@@ -85,10 +85,10 @@ Namespace Tests
         Assert.AreEqual(tabla(0).interes + tabla(1).interes, m_venta.interes_pagado)
         Assert.AreEqual(tabla(0).manejo + tabla(1).manejo, m_venta.manejo_pagado)
         Assert.AreEqual(33.03D, m_venta.mora_pagado)
-        Assert.AreEqual(350D, m_venta.get_gastos_pagado(""))
-        Assert.AreEqual(200D, m_venta.get_gastos_pagado("Iva"))
-        Assert.AreEqual(100D, m_venta.get_gastos_pagado("Agua"))
-        Assert.AreEqual(50D, m_venta.get_gastos_pagado("Escritura"))
+        Assert.AreEqual(350D, m_venta.gastos_pagado(""))
+        Assert.AreEqual(200D, m_venta.gastos_pagado("Iva"))
+        Assert.AreEqual(100D, m_venta.gastos_pagado("Agua"))
+        Assert.AreEqual(50D, m_venta.gastos_pagado("Escritura"))
     End Sub
 
     <Test()> Public Sub CuotaParcialRecibos()
@@ -104,10 +104,10 @@ Namespace Tests
         Assert.AreEqual(tabla(0).interes, m_venta.interes_pagado)
         Assert.AreEqual(tabla(0).manejo, m_venta.manejo_pagado)
         Assert.AreEqual(33.03D, m_venta.mora_pagado)
-        Assert.AreEqual(175D, m_venta.get_gastos_pagado(""))
-        Assert.AreEqual(100D, m_venta.get_gastos_pagado("Iva"))
-        Assert.AreEqual(50D, m_venta.get_gastos_pagado("Agua"))
-        Assert.AreEqual(25D, m_venta.get_gastos_pagado("Escritura"))
+        Assert.AreEqual(175D, m_venta.gastos_pagado(""))
+        Assert.AreEqual(100D, m_venta.gastos_pagado("Iva"))
+        Assert.AreEqual(50D, m_venta.gastos_pagado("Agua"))
+        Assert.AreEqual(25D, m_venta.gastos_pagado("Escritura"))
     End Sub
 
     <Test()> Public Sub MoraNotas()
@@ -129,9 +129,9 @@ Namespace Tests
         Assert.AreEqual(0D, m_venta.lista_pagos(0).gastos_pagados(1).monto)
         Assert.AreEqual(0D, m_venta.lista_pagos(0).gastos_pagados(2).monto)
 
-        Assert.AreEqual(0D, m_venta.get_gastos_pagado("Iva"))
-        Assert.AreEqual(0D, m_venta.get_gastos_pagado("Agua"))
-        Assert.AreEqual(0D, m_venta.get_gastos_pagado("Escritura"))
+        Assert.AreEqual(0D, m_venta.gastos_pagado("Iva"))
+        Assert.AreEqual(0D, m_venta.gastos_pagado("Agua"))
+        Assert.AreEqual(0D, m_venta.gastos_pagado("Escritura"))
     End Sub
 End Class
 End Namespace

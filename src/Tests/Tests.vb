@@ -114,7 +114,7 @@ Namespace Tests
                 Assert.AreEqual(1278.58D, .total)
                 Assert.AreEqual(.total, .saldo_por_pagar)
                 Assert.AreEqual(175D, x(""))
-                Assert.AreEqual(x(""), .get_total_gastos_por_pagar(""))
+                Assert.AreEqual(x(""), .total_gastos_por_pagar(""))
 
             End With
         End Sub
@@ -195,7 +195,7 @@ Namespace Tests
                         String.Format("Cuota: {0}, Escritura por pagar", aCuota.index))
                     Assert.AreEqual( _
                         175D, _
-                        .get_total_gastos_por_pagar(""), _
+                        .total_gastos_por_pagar(""), _
                         String.Format("Cuota: {0}, total gastos por pagar", aCuota.index))
 
                     ' The expected saldo_por_pagar is the expected row's total plus the 175 of
@@ -204,7 +204,7 @@ Namespace Tests
                         aCuota.total + 175D, .saldo_por_pagar, _
                         String.Format("Cuota: {0}, saldo por pagar", aCuota.index))
 
-                    ' A lookup by name, through the indexer or get_total_gastos_por_pagar, returns
+                    ' A lookup by name, through the indexer or total_gastos_por_pagar, returns
                     ' that single gasto's share, unlike the empty-name totals above.
                     Assert.AreEqual( _
                         100D, _
@@ -221,15 +221,15 @@ Namespace Tests
 
                     Assert.AreEqual( _
                         100D, _
-                        .get_total_gastos_por_pagar("Iva"), _
+                        .total_gastos_por_pagar("Iva"), _
                         String.Format("Cuota: {0}, Iva por pagar", aCuota.index))
                     Assert.AreEqual( _
                         50D, _
-                        .get_total_gastos_por_pagar("Agua"), _
+                        .total_gastos_por_pagar("Agua"), _
                         String.Format("Cuota: {0}, Agua por pagar", aCuota.index))
                     Assert.AreEqual( _
                         25D, _
-                        .get_total_gastos_por_pagar("Escritura"), _
+                        .total_gastos_por_pagar("Escritura"), _
                         String.Format("Cuota: {0}, Escritura por pagar", aCuota.index))
 
                 End With
@@ -301,7 +301,7 @@ Namespace Tests
             Assert.AreEqual(161136D, cta_ctrl.saldo_por_pagar_sin_mora)
             Assert.AreEqual(4028.4D, cta_ctrl.mora_por_pagar)
             'debo pagar todos los gastos
-            Assert.AreEqual(2000D, cta_ctrl.get_total_gastos_pagados("Iva"))
+            Assert.AreEqual(2000D, cta_ctrl.total_gastos_pagados("Iva"))
             'no pago capital por que no he cubierto el total de lo diluido
             Assert.AreEqual(0D, cta_ctrl.capital_pagado)
 
@@ -315,9 +315,9 @@ Namespace Tests
 
             cta_ctrl = m_venta.cuotas(1)
             Assert.AreEqual(4028.4D, cta_ctrl.mora_pagada)
-            Assert.AreEqual(15936D, cta_ctrl.get_total_gastos_pagados("Iva"))
-            Assert.AreEqual(5000D, cta_ctrl.get_total_gastos_pagados("Agua"))
-            Assert.AreEqual(9400D, cta_ctrl.get_total_gastos_pagados("Escritura"))
+            Assert.AreEqual(15936D, cta_ctrl.total_gastos_pagados("Iva"))
+            Assert.AreEqual(5000D, cta_ctrl.total_gastos_pagados("Agua"))
+            Assert.AreEqual(9400D, cta_ctrl.total_gastos_pagados("Escritura"))
             Assert.AreEqual(528D * 100, cta_ctrl.capital_pagado)
             ' Item(2) is nota N1; its whole 134.28 is expected to have gone to mora.
             Assert.AreEqual(mora, lista_pagos.Item(2).mora_pagado)

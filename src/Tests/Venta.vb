@@ -6,7 +6,7 @@
 ' saldo_a_financiar are computed here from the sale's own fields.
 Namespace Tests
 Public Class Venta
-    Implements IVenta
+    Implements IVenta, IEnumerable(Of Cuota)
 
     ''' <summary>
     ''' Does all the schedule computation; it is created once in New and never replaced here, so
@@ -272,7 +272,7 @@ Public Class Venta
     ''' </summary>
     Public ReadOnly Property gastos_pagado(Optional ByVal tipoGasto As String = "") As Decimal
         Get
-            Return _tc.get_gastos_pagado(tipoGasto)
+            Return _tc.gastos_pagado(tipoGasto)
         End Get
     End Property
 
@@ -301,7 +301,15 @@ Public Class Venta
         Return _tc.cuotas(index - 1)
     End Function
 
-    Public Function get_enumerator() As System.Collections.Generic.IEnumerator(Of Cuota) Implements IVenta.get_enumerator
+    Public Function get_enumerator() As System.Collections.Generic.IEnumerator(Of Cuota) Implements IVenta.get_enumerator, IEnumerable(Of Cuota).GetEnumerator
+        Return _tc.get_enumerator()
+    End Function
+
+    Private Function get_enumerator_general() As IEnumerator Implements IEnumerable.GetEnumerator
+        Return _tc.get_enumerator()
+    End Function
+
+    Public Function enumerator() As IEnumerator(Of Cuota)
         Return _tc.get_enumerator()
     End Function
 

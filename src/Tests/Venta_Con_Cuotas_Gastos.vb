@@ -122,16 +122,16 @@ Namespace Tests
                 Assert.AreEqual(166.67D, m_cuota("Agua"), String.Format("Cuota: {0}, Agua por pagar", fila.index))
                 Assert.AreEqual(100D, m_cuota("Escritura"), String.Format("Cuota: {0}, Escritura por pagar", fila.index))
 
-                ' monto_por_pagar per expense, and get_total_gastos_por_pagar with the same name
+                ' monto_por_pagar per expense, and total_gastos_por_pagar with the same name
                 ' rule, must match the billed shares because nothing is paid.
                 Assert.AreEqual(333.33D, m_cuota.gastos(0).monto_por_pagar, String.Format("Cuota: {0}, Iva por pagar", fila.index))
                 Assert.AreEqual(166.67D, m_cuota.gastos(1).monto_por_pagar, String.Format("Cuota: {0}, Agua por pagar", fila.index))
                 Assert.AreEqual(100D, m_cuota.gastos(2).monto_por_pagar, String.Format("Cuota: {0}, Escritura por pagar", fila.index))
 
-                Assert.AreEqual(600D, m_cuota.get_total_gastos_por_pagar(""), String.Format("Cuota: {0}, total gastos por pagar", fila.index))
-                Assert.AreEqual(333.33D, m_cuota.get_total_gastos_por_pagar("Iva"), String.Format("Cuota: {0}, Iva por pagar", fila.index))
-                Assert.AreEqual(166.67D, m_cuota.get_total_gastos_por_pagar("Agua"), String.Format("Cuota: {0}, Agua por pagar", fila.index))
-                Assert.AreEqual(100D, m_cuota.get_total_gastos_por_pagar("Escritura"), String.Format("Cuota: {0}, Escritura por pagar", fila.index))
+                Assert.AreEqual(600D, m_cuota.total_gastos_por_pagar(""), String.Format("Cuota: {0}, total gastos por pagar", fila.index))
+                Assert.AreEqual(333.33D, m_cuota.total_gastos_por_pagar("Iva"), String.Format("Cuota: {0}, Iva por pagar", fila.index))
+                Assert.AreEqual(166.67D, m_cuota.total_gastos_por_pagar("Agua"), String.Format("Cuota: {0}, Agua por pagar", fila.index))
+                Assert.AreEqual(100D, m_cuota.total_gastos_por_pagar("Escritura"), String.Format("Cuota: {0}, Escritura por pagar", fila.index))
 
                 Assert.AreEqual(fila.total, m_cuota.saldo_por_pagar, String.Format("Cuota: {0}, saldo por pagar", fila.index))
             End If
