@@ -900,6 +900,8 @@ Public Class TablaCuotas
     Public Overloads Sub calcular_tabla(ByVal aLaFecha As Date, ByVal IPagos As List(Of IPago), ByVal fechaCorte As Date, Optional solo_notas As Boolean = False)
         ' Starting from Nothing means the first payment always triggers a late-fee pass.
         Dim fecha_ultimo_pago As Date = Nothing
+        ' An unset cut-off is no cut-off: every capital payment counts as early.
+        If fechaCorte = Nothing Then fechaCorte = Date.MaxValue
 
         _pagos = New List(Of IPago)
         _pagos.AddRange(IPagos)
