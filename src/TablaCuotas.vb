@@ -886,8 +886,30 @@ Public Class TablaCuotas
         End While
     End Sub
 
+    ''' <summary>
+    ''' Cancels what instalments due after the sale's fecha_desistimiento still owe, late fees
+    ''' included. Their original amounts drop to what was paid, so the paid totals stay true;
+    ''' instalments due on or before that date keep what they owe. Every entry stays in the table.
+    ''' </summary>
     Private Sub aplicar_desistimiento()
-
+        For Each cuota As Cuota In _cuotas
+            If cuota.fecha > _venta.fecha_desistimiento Then
+                With cuota
+                    .capital -= .capital_por_pagar
+                    .interes -= .interes_por_pagar
+                    .manejo -= .manejo_por_pagar
+                    .mora -= .mora_por_pagar
+                    .capital_por_pagar = 0
+                    .interes_por_pagar = 0
+                    .manejo_por_pagar = 0
+                    .mora_por_pagar = 0
+                    For Each gasto As Gasto In .gastos
+                        gasto.monto -= gasto.monto_por_pagar
+                        gasto.monto_por_pagar = 0
+                    Next
+                End With
+            End If
+        Next
     End Sub
 
 #Region "Engine"

@@ -136,6 +136,28 @@ Namespace Tests
 
     End Sub
 
+    <Test()> Public Sub Cuotas_Posteriores_Canceladas()
+
+        ' Instalment 1 is paid in full; the withdrawal falls after instalment 2 is due, and the
+        ' account is read months later, when late fees run on every instalment due by then.
+        Dim pagos As New List(Of IPago)
+        pagos.Add(New Recibo("1", m_venta.cuotas(1).total, #10/15/2006#, TipoPago.Cuota))
+        m_venta.fecha_desistimiento = #11/20/2006#
+        m_venta.calcular_tabla(#3/1/2007#, pagos, False)
+
+        Dim cuotas() As Cuota = m_venta.copia_lista
+        Assert.AreEqual(10, cuotas.Length)
+        ' Instalment 2 still owes its 1278.58 and 106 days of late fee: 1278.58 × 0.025 / 30 × 106.
+        Assert.AreEqual(1278.58D + 112.94D, cuotas(1).saldo_por_pagar)
+        Assert.AreEqual(0D, cuotas(2).saldo_por_pagar)
+        Assert.AreEqual(0D, cuotas(2).mora)
+        Assert.AreEqual(cuotas(1).mora_por_pagar, m_venta.mora_por_pagar)
+        ' Only instalment 1 counts as paid, and the sale still owes instalment 2's capital alone.
+        Assert.AreEqual(cuotas(0).total, m_venta.total_pagado)
+        Assert.AreEqual(175D, m_venta.gastos_pagado())
+        Assert.AreEqual(cuotas(1).capital, m_venta.total_capital - m_venta.capital_pagado)
+
+    End Sub
 
 End Class
 
