@@ -374,7 +374,6 @@ Public Class TablaCuotas
             For Each cuota As Cuota In _cuotas
                 If Not cuota.vencida Then
                     saldo += cuota.saldo_por_pagar
-                    Return saldo
                 End If
             Next
             Return saldo

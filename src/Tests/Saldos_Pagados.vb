@@ -91,6 +91,18 @@ Namespace Tests
         Assert.AreEqual(50D, m_venta.gastos_pagado("Escritura"))
     End Sub
 
+    ''' <summary>
+    ''' On 11/25/2006 only the 10/15 installment is overdue; the nine others, all still owed, are
+    ''' the balance yet to fall due.
+    ''' </summary>
+    <Test()> Public Sub SaldoPorVencer()
+        Dim tc As New TablaCuotas(m_venta)
+        tc.calcular_tabla(#11/25/2006#, New List(Of IPago), Nothing)
+
+        Assert.AreEqual(tc.total_por_pagar - tc.cuotas(0).saldo_por_pagar, tc.saldo_por_vencer)
+        Assert.AreEqual(tc.cuotas(0).saldo_por_pagar, tc.saldo_vencido)
+    End Sub
+
     <Test()> Public Sub CuotaParcialRecibos()
         Dim lista As New List(Of IPago)
         lista.Add(New Recibo("1", 1000, #11/15/2006#, TipoPago.Cuota))
