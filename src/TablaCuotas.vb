@@ -806,7 +806,7 @@ Public Class TablaCuotas
                     If monto_pagado = 0 Then Exit Sub
                 Else
                     If cuota.vencida Then
-                        Pago.atrasado_pagado += (cuota.saldo_por_pagar - monto_pagado)
+                        Pago.atrasado_pagado += monto_pagado
                     End If
 
                     If monto_pagado >= cuota.interes_por_pagar Then
@@ -952,6 +952,8 @@ Public Class TablaCuotas
                     .interes_pagado = 0
                     .mora_pagado = 0
                     .iva_mora_pagado = 0
+                    .enganche_pagado = 0
+                    .atrasado_pagado = 0
                     .gastos_pagados = New List(Of Gasto)
 
                     For Each gasto As Gasto In _venta.gastos

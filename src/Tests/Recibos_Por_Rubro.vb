@@ -515,6 +515,22 @@ Namespace Tests
         Assert.AreEqual(0D, pagos(1).mora_pagado)
         Assert.AreEqual(0D, pagos(1).atrasado_pagado)
     End Sub
+
+    ''' <summary>
+    ''' A 500 receipt on 11/1/2006 only partly covers the overdue 10/15 installment: all 500 counts
+    ''' as overdue paid, and running the same receipts again does not add to their totals.
+    ''' </summary>
+    <Test()> Public Sub pagoParcialAtrasado()
+        Dim pagos As New List(Of IPago)
+        pagos.Add(New Recibo("Enganche", 3000, #9/15/2006#, TipoPago.Cuota))
+        pagos.Add(New Recibo("1", 500, #11/1/2006#, TipoPago.Cuota))
+        m_venta.calcular_tabla(#11/1/2006#, pagos, False)
+        m_venta.calcular_tabla(#11/1/2006#, pagos, False)
+        pagos = m_venta.lista_pagos()
+
+        Assert.AreEqual(3000D, pagos(0).enganche_pagado)
+        Assert.AreEqual(500D, pagos(1).atrasado_pagado)
+    End Sub
     
     
 End Class
