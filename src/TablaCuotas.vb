@@ -116,7 +116,7 @@ Public Class TablaCuotas
                 .fecha_primera_cuota_enganche = .fecha_primera_cuota.AddMonths(-1 * .cantidad_cuotas_enganche)
             End If
 
-            agregar_cuotas("Enganche", .cantidad_cuotas_enganche, .enganche, .fecha_primera_cuota_enganche, 0, 0)
+            agregar_cuotas(Cuota.TIPO_ENGANCHE, .cantidad_cuotas_enganche, .enganche, .fecha_primera_cuota_enganche, 0, 0)
             ajustar_ultima_cuota()
         End With
     End Sub
@@ -127,7 +127,7 @@ Public Class TablaCuotas
     ''' </summary>
     Private Sub calcular_cuotas()
         With _venta
-            agregar_cuotas("Cuota", .cantidad_cuotas, .saldo_a_financiar, .fecha_primera_cuota, .interes_anual, .manejo_anual)
+            agregar_cuotas(Cuota.TIPO_CUOTA, .cantidad_cuotas, .saldo_a_financiar, .fecha_primera_cuota, .interes_anual, .manejo_anual)
             ajustar_ultima_cuota()
         End With
     End Sub
@@ -141,7 +141,7 @@ Public Class TablaCuotas
         With _venta
             If .cantidad_cuotas_gastos = 0 Then .cantidad_cuotas_gastos = 1
 
-            agregar_cuotas("Gastos", .cantidad_cuotas_gastos, .total_gastos, .fecha_primera_cuota.AddMonths(.cantidad_cuotas), 0, 0)
+            agregar_cuotas(Cuota.TIPO_GASTOS, .cantidad_cuotas_gastos, .total_gastos, .fecha_primera_cuota.AddMonths(.cantidad_cuotas), 0, 0)
             ajustar_ultima_cuota()
         End With
     End Sub
@@ -400,7 +400,7 @@ Public Class TablaCuotas
         Get
             Dim saldo As Decimal = 0
             For Each cuota As Cuota In _cuotas
-                If cuota.tipo = "Enganche" Then
+                If cuota.tipo = Cuota.TIPO_ENGANCHE Then
                     saldo += cuota.saldo_por_pagar_sin_mora
                 End If
             Next
@@ -543,7 +543,7 @@ Public Class TablaCuotas
     ''' for 10 days gives 1000 * 0.001 * 10 = 10.00.
     ''' </summary>
     Private Function calculo_mora(ByVal saldo As Decimal, ByVal dias_vencidos As Integer, ByVal mora_mensual As Decimal) As Decimal
-        Return Math.Round(Convert.ToDecimal(saldo * (mora_mensual / 30) * dias_vencidos), 2, MidpointRounding.ToEven)
+        Return Math.Round(saldo * (mora_mensual / 30) * dias_vencidos, 2, MidpointRounding.ToEven)
     End Function
     ''' <summary>
     ''' Days from the due date to a_la_fecha. Once the delay is greater than the grace days, the
@@ -553,7 +553,6 @@ Public Class TablaCuotas
     Private Function dias_vencidos(ByVal fecha_pago As Date, ByVal a_la_fecha As Date, ByVal dias_gracia As Integer) As Integer
         Dim retraso As Integer
         Dim delay As Long
-        Dim orden As Integer = Date.Compare(fecha_pago, a_la_fecha)
 
         delay = DateDiff(DateInterval.Day, fecha_pago, a_la_fecha)
         If (delay - dias_gracia) > 0 Then
@@ -572,7 +571,7 @@ Public Class TablaCuotas
     ''' </summary>
     Private Sub aplicar_mora(ByVal a_la_fecha As Date, ByVal dias_gracia As Integer, ByVal mora_mensual As Decimal)
         For Each cuota As Cuota In _cuotas
-            If Not cuota.pagada And cuota.tipo <> "Gastos" Then
+            If Not cuota.pagada And cuota.tipo <> Cuota.TIPO_GASTOS Then
                 Dim dias As Integer
                 dias = dias_vencidos(cuota.fecha, a_la_fecha, dias_gracia)
                 If dias <= 0 Then Exit For
@@ -739,7 +738,7 @@ Public Class TablaCuotas
                     Pago.capital_pagado += monto_pagado
                     cuota.capital_por_pagar -= monto_pagado
 
-                    If cuota.tipo = "Enganche" Then
+                    If cuota.tipo = Cuota.TIPO_ENGANCHE Then
                         Pago.enganche_pagado += monto_pagado
                     End If
 
@@ -875,7 +874,7 @@ Public Class TablaCuotas
                     Pago.capital_pagado += monto_pagado
                     cuota.capital_por_pagar -= monto_pagado
 
-                    If cuota.tipo = "Enganche" Then
+                    If cuota.tipo = Cuota.TIPO_ENGANCHE Then
                         Pago.enganche_pagado += monto_pagado
                     End If
 
@@ -918,14 +917,14 @@ Public Class TablaCuotas
     ''' fees are charged before the first payment of each new date and once more at aLaFecha, unless
     ''' the last payment fell on that date.
     ''' </summary>
-    Public Overloads Sub calcular_tabla(ByVal aLaFecha As Date, ByVal IPagos As List(Of IPago), ByVal fechaCorte As Date, Optional solo_notas As Boolean = False)
+    Public Overloads Sub calcular_tabla(ByVal aLaFecha As Date, ByVal pagos As List(Of IPago), ByVal fechaCorte As Date, Optional solo_notas As Boolean = False)
         ' Starting from Nothing means the first payment always triggers a late-fee pass.
         Dim fecha_ultimo_pago As Date = Nothing
         ' An unset cut-off is no cut-off: every capital payment counts as early.
         If fechaCorte = Nothing Then fechaCorte = Date.MaxValue
 
         _pagos = New List(Of IPago)
-        _pagos.AddRange(IPagos)
+        _pagos.AddRange(pagos)
 
         calcular_tabla()
 
