@@ -226,11 +226,11 @@ Public Class Venta
         Get
             ' Sums the sale-level gasto amounts, not the diluted per-cuota shares: 1000 + 500 +
             ' 250 gives 1750.
-            Dim j As Decimal = 0
-            For Each i As Gasto In gastos
-                j += i.monto
+            Dim total As Decimal = 0
+            For Each gasto As Gasto In gastos
+                total += gasto.monto
             Next
-            Return j
+            Return total
         End Get
     End Property
 
